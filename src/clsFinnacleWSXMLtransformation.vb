@@ -657,10 +657,10 @@ Public Class clsFinnacleWSXMLtransformation
                 ' negative.
                 BookedBalance = BookedBalance.Insert(BookedBalance.Trim().Length - 2, ".")
                 FreeBalance = FreeBalance.Insert(FreeBalance.Trim().Length - 2, ".")
-                ' The value written to FreeBalance is this converted booked-balance slice.
+                ' The value written to FreeBalance is this converted free-balance slice.
                 ' Convert.ToDecimal uses the current culture, which has to read the inserted point
                 ' as the decimal separator.
-                Dim Amount As String = CStr(Convert.ToDecimal(BookedBalance))
+                Dim Amount As String = CStr(Convert.ToDecimal(FreeBalance))
                 Call AddXMLNode(xmlIntegraResponse, Data, "Status", "S")
                 ' On success ErrorDesc and the echoed values are trimmed; the failure branch
                 ' writes ErrorDesc exactly as returned.
