@@ -65,52 +65,34 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub ModifyHold_Rise_SendsPAndTheDifference()
-        Dim refNo As String = NewRef()
-        Dim requestId As Integer
-        Hold(4, refNo, "2002003", "1000")
-        Dim reply As XmlDocument = Hold(26, refNo, "2002003", "1500", requestId)
-        Assert.Equal("INT_Response_AccountHoldModify", reply.DocumentElement.Name)
-        Assert.Equal("S", Field(reply, "Status"))
-        Assert.StartsWith("P", SentField(requestId, "PrivateUse125"))
-        Assert.Equal("500", SentField(requestId, "AmountTransaction"))
-        Assert.Equal("8500.00", Field(Balance("2002003"), "FreeBalance"))
+    Public Sub ModifyHold_SendsTheSignAndTheDifference()
+        ' Account, new total against a hold of 1000, marker and amount sent, free balance after.
+        For Each c As String() In {New String() {"2002003", "1500", "P", "500", "8500.00"}, New String() {"2002004", "800", "N", "200", "9200.00"}}
+            Dim refNo As String = NewRef()
+            Dim requestId As Integer
+            Hold(4, refNo, c(0), "1000")
+            Dim reply As XmlDocument = Hold(26, refNo, c(0), c(1), requestId)
+            Assert.Equal("INT_Response_AccountHoldModify", reply.DocumentElement.Name)
+            Assert.Equal("S", Field(reply, "Status"))
+            Assert.StartsWith(c(2), SentField(requestId, "PrivateUse125"))
+            Assert.Equal(c(3), SentField(requestId, "AmountTransaction"))
+            Assert.Equal(c(4), Field(Balance(c(0)), "FreeBalance"))
+        Next
     End Sub
 
     <Fact>
-    Public Sub ModifyHold_Fall_SendsNAndTheDifference()
-        Dim refNo As String = NewRef()
-        Dim requestId As Integer
-        Hold(4, refNo, "2002004", "1000")
-        Assert.Equal("S", Field(Hold(26, refNo, "2002004", "800", requestId), "Status"))
-        Assert.StartsWith("N", SentField(requestId, "PrivateUse125"))
-        Assert.Equal("200", SentField(requestId, "AmountTransaction"))
-        Assert.Equal("9200.00", Field(Balance("2002004"), "FreeBalance"))
-    End Sub
-
-    <Fact>
-    Public Sub ReleaseHold_SendsTheLatestStoredAmount()
+    Public Sub ReleaseHold_SendsTheLatestSuccessfulAmount()
         Dim refNo As String = NewRef()
         Dim requestId As Integer
         Hold(4, refNo, "2002005", "1000")
         Hold(26, refNo, "2002005", "1500")
+        Assert.Equal("F", Field(Hold(26, refNo, "2002005", "99999"), "Status"))
         Dim reply As XmlDocument = Hold(5, refNo, "2002005", , requestId)
         Assert.Equal("INT_Response_SetAccountUnHold", reply.DocumentElement.Name)
         Assert.Equal("S", Field(reply, "Status"))
         Assert.StartsWith("N", SentField(requestId, "PrivateUse125"))
         Assert.Equal("1500", SentField(requestId, "AmountTransaction"))
         Assert.Equal("10000.00", Field(Balance("2002005"), "FreeBalance"))
-    End Sub
-
-    <Fact>
-    Public Sub ReleaseHold_IgnoresADeclinedChange()
-        Dim refNo As String = NewRef()
-        Dim requestId As Integer
-        Hold(4, refNo, "2002006", "1000")
-        Assert.Equal("F", Field(Hold(26, refNo, "2002006", "5000"), "Status"))
-        Hold(5, refNo, "2002006", , requestId)
-        Assert.Equal("1000", SentField(requestId, "AmountTransaction"))
-        Assert.Equal("3000.00", Field(Balance("2002006"), "FreeBalance"))
     End Sub
 
     <Fact>
