@@ -5,7 +5,7 @@ Public Class clsFinnacleWSConnector
 
     ''' <summary>Service URL (FINWS_SERVICE_URL), read on every call; the default points at the
     ''' loopback stand-in that stubs/start.sh starts.</summary>
-    Public Shared ReadOnly Property ServiceUrl As String
+    Private Shared ReadOnly Property ServiceUrl As String
         Get
             Return If(Environment.GetEnvironmentVariable("FINWS_SERVICE_URL"), "http://localhost:18080/finws/")
         End Get
