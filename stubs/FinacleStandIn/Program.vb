@@ -59,10 +59,10 @@ Module Program
     Private Function Answer(ByVal request As XmlDocument) As String
         Dim account As String = AccountOf(request)
         Dim marker As String = Field(request, "PrivateUse125")
-        Dim target As String = Field(request, "AcID2")
+        Dim target As String = Field(request, "AcID2")?.Trim()
         Dim extra As String = ""
         Dim code As String = "000"
-        If Not Balances.ContainsKey(account) OrElse (target IsNot Nothing AndAlso Not Balances.ContainsKey(target.Trim())) Then
+        If Not Balances.ContainsKey(account) OrElse (target IsNot Nothing AndAlso Not Balances.ContainsKey(target)) Then
             code = "114"
         ElseIf marker IsNot Nothing OrElse target IsNot Nothing Then
             Dim amount As Decimal = Decimal.Parse(Field(request, "AmountTransaction"), CultureInfo.InvariantCulture)
@@ -74,7 +74,7 @@ Module Program
                 Holds(account) += amount
             Else
                 Balances(account) -= amount
-                Balances(target.Trim()) += amount
+                Balances(target) += amount
             End If
         Else
             extra = "<AdditionalPrivateData>" & New String(" "c, 18) & Figure(Balances(account)) & New String(" "c, 17) &
