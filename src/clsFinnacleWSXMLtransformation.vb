@@ -999,12 +999,11 @@ Public Class clsFinnacleWSXMLtransformation
 
     ''' <summary>This function is used for Create the full Path of Tag of xml using parameter of Integra Request and return value which is present in Integra Request<PARAM name="xmlDocfromIntegra"></PARAM><PARAM name="strNodePath"></PARAM><EXCEPTION cref="Exception(Exception ex)"></EXCEPTION></summary>
     Private Function GetSingleNodeTextbyNodePath(ByVal xmlDocfromIntegra As System.Xml.XmlDocument, ByVal strNodePath As String) As String
-        ' Puts the name of the document's first child in front of a path such as /Data/AccountNo,
-        ' giving Root/Data/AccountNo, which is evaluated relative to the document node. The first
-        ' child must be the root element: if it is an XML declaration or a comment, the path
-        ' starts with the wrong name, nothing matches and InnerXml on Nothing throws. The result
-        ' is InnerXml, so markup characters come back in escaped form.
-        strNodePath = xmlDocfromIntegra.FirstChild.LocalName & strNodePath
+        ' Puts the name of the document's root element in front of a path such as /Data/AccountNo,
+        ' giving Root/Data/AccountNo, which is evaluated relative to the document node, so an XML
+        ' declaration or a comment before the root does not matter. The result is InnerXml, so
+        ' markup characters come back in escaped form.
+        strNodePath = xmlDocfromIntegra.DocumentElement.LocalName & strNodePath
         Dim selectNode = xmlDocfromIntegra.SelectSingleNode(strNodePath)
         Return selectNode.InnerXml
     End Function

@@ -55,6 +55,8 @@ Public Class JobTests
         Assert.Equal("2002001", Field(reply, "AccountNo"))
         Assert.Equal("USD", Field(reply, "Currency"))
         Assert.Equal("1234.56", Field(reply, "FreeBalance"))
+        Dim declared As XmlDocument = Run(3, "<?xml version=""1.0""?><!-- enquiry --><Root><Data><CustId>C1</CustId><AccountNo>2002001</AccountNo></Data></Root>")
+        Assert.Equal("1234.56", Field(declared, "FreeBalance"))
     End Sub
 
     <Fact>
