@@ -153,6 +153,8 @@ Public Class JobTests
         Dim reply As XmlDocument = Hold(4, NewRef(), "2002011", "100", requestId)
         Assert.Equal(requestId.ToString().PadLeft(12, "0"c), SentField(requestId, "STAN"))
         Assert.Equal("2002011", SentField(requestId, "ExtendedPAN"))
+        Dim sentAt As Date = Date.ParseExact(SentField(requestId, "DateTimeLocalTransaction"), "yyyyMMddHHmmss", Nothing)
+        Assert.InRange(Date.Now - sentAt, TimeSpan.Zero, TimeSpan.FromMinutes(1))
         Assert.Equal(reply.InnerXml, SavedText(requestId, 1))
         Using con As New NpgsqlConnection(PgConnection)
             con.Open()
