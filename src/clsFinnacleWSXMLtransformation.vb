@@ -73,7 +73,7 @@ Public Class clsFinnacleWSXMLtransformation
             ' Stamps the start of processing with status 2 before any other work, so a request
             ' that fails later still has a recorded start time.
             objclsDBUpdate.UpdateRequestStatusByReqId(iRequest_Id, 2, "Request_ProcessTime") '	Processing Stating Time
-            Dim xmlDocFinWSResp As System.Xml.XmlDocument = New System.Xml.XmlDocument()
+            Dim xmlDocFinWSReq As System.Xml.XmlDocument = New System.Xml.XmlDocument()
             Dim xmlDocIntegraResp As System.Xml.XmlDocument = New System.Xml.XmlDocument()
             Dim blnSucceed As Boolean = True
             ' This must be set before a builder runs, because each builder pads it into the STAN
@@ -81,33 +81,33 @@ Public Class clsFinnacleWSXMLtransformation
             iTxnRefNum = iRequest_Id
 
             ' Each known mode first loads its own default parameters and then fills the
-            ' still-empty xmlDocFinWSResp with a single XML root. The order matters because every
+            ' still-empty xmlDocFinWSReq with a single XML root. The order matters because every
             ' builder reads xmlFinacleDefaultParam, and the document must be empty because a
             ' second root element is not allowed.
             Select Case iInterface_Mode
                 Case Interface_Name.AccountBalance
                     xmlFinacleDefaultParam = GetDefaultParametersXML(iInterface_Mode)
 
-                    CreateRequestDataBlockAccountBalanceXml(xmlDocFinWSResp, xmlDocIntegraRequest)
+                    CreateRequestDataBlockAccountBalanceXml(xmlDocFinWSReq, xmlDocIntegraRequest)
                 Case Interface_Name.AccountHold
                     xmlFinacleDefaultParam = GetDefaultParametersXML(iInterface_Mode)
 
-                    CreateRequestDataBlockAccountHoldXml(xmlDocFinWSResp, xmlDocIntegraRequest)
+                    CreateRequestDataBlockAccountHoldXml(xmlDocFinWSReq, xmlDocIntegraRequest)
                 Case Interface_Name.AccountHoldModify
                     xmlFinacleDefaultParam = GetDefaultParametersXML(iInterface_Mode)
 
-                    CreateRequestDataBlockAccountHoldModifyXml(xmlDocFinWSResp, xmlDocIntegraRequest)
+                    CreateRequestDataBlockAccountHoldModifyXml(xmlDocFinWSReq, xmlDocIntegraRequest)
                 Case Interface_Name.AccountUnHold
                     xmlFinacleDefaultParam = GetDefaultParametersXML(iInterface_Mode)
 
-                    CreateRequestDataBlockAccountUnHoldXml(xmlDocFinWSResp, xmlDocIntegraRequest)
+                    CreateRequestDataBlockAccountUnHoldXml(xmlDocFinWSReq, xmlDocIntegraRequest)
 
                 ' The transfer mode uses the auto-authorization builder, which reads a set of CrDr
                 ' entries instead of a single AccountNo.
                 Case Interface_Name.AccountBalanceTransfer
                     xmlFinacleDefaultParam = GetDefaultParametersXML(iInterface_Mode)
 
-                    CreateRequestDataBlockAutoAuthorizationEntriesXml(xmlDocFinWSResp, xmlDocIntegraRequest)
+                    CreateRequestDataBlockAutoAuthorizationEntriesXml(xmlDocFinWSReq, xmlDocIntegraRequest)
 
                 ' An unknown mode skips both the parameter load and the send; blnSucceed sends the
                 ' code below to the invalid-interface error.
@@ -118,11 +118,10 @@ Public Class clsFinnacleWSXMLtransformation
 
             ' Receives a reparsed copy of the outgoing request; the connector is given this copy
             ' rather than the built document.
-            Dim xmlFinalFinWSResp As System.Xml.XmlDocument = New System.Xml.XmlDocument()
+            Dim xmlFinalFinWSReq As System.Xml.XmlDocument = New System.Xml.XmlDocument()
             If blnSucceed Then
-                ' Despite its name, xmlDocFinWSResp holds the outgoing request built above; from
-                ' here on it is handled as text.
-                Dim strFinwsReqXml = xmlDocFinWSResp.InnerXml
+                ' From here on the request built above is handled as text.
+                Dim strFinwsReqXml = xmlDocFinWSReq.InnerXml
                 ' Adds the xsi prefix to any schemaLocation= text in the serialized request before
                 ' it is logged and reparsed.
                 strFinwsReqXml = strFinwsReqXml.Replace("schemaLocation=", "xsi:schemaLocation=")
@@ -135,11 +134,11 @@ Public Class clsFinnacleWSXMLtransformation
                 ' saved later as type 1 under the same request id.
                 objclsDBUpdate.SaveRequestResponseXML(iRequest_Id, 2, sFinwsReqXml)
 
-                xmlFinalFinWSResp.LoadXml(strFinwsReqXml)
+                xmlFinalFinWSReq.LoadXml(strFinwsReqXml)
                 ' GetResponseFromFinWSByInterfaceName catches communication and mapping exceptions
                 ' and returns error documents for them, so this line normally yields a document
                 ' rather than throwing.
-                xmlDocIntegraResp = GetResponseFromFinWSByInterfaceName(xmlFinalFinWSResp, xmlDocIntegraRequest, iInterface_Mode, iRequest_Id)
+                xmlDocIntegraResp = GetResponseFromFinWSByInterfaceName(xmlFinalFinWSReq, xmlDocIntegraRequest, iInterface_Mode, iRequest_Id)
             Else
                 ' The error code is empty, but GenerateErrorXml uses this message directly because
                 ' it is longer than two characters.
