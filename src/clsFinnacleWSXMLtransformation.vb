@@ -466,13 +466,13 @@ Public Class clsFinnacleWSXMLtransformation
                 iCount += 1
                 ' Type must be a child element of each entry; if it or any field read below is
                 ' missing, the indexer returns Nothing and InnerText throws.
-                Dim strTaxType As String = Item("Type").InnerText
+                Dim strEntryType As String = Item("Type").InnerText
 
                 ' An entry whose Type is exactly Dr fills the Cr-prefixed variables, and every
                 ' other Type, including lower-case dr, fills the Dr-prefixed ones. A later entry
                 ' of the same kind overwrites an earlier one, so with several entries only the
                 ' last of each kind is sent.
-                Select Case strTaxType
+                Select Case strEntryType
                     Case "Dr"
                         CrTxnAmountFCY = Item("TxnAmountFCY").InnerText
                         CrAccountId = Item("AccountNo").InnerText
@@ -1245,11 +1245,11 @@ Public Class clsFinnacleWSXMLtransformation
         ' returned scalar must convert with CDec. The hold-change and release builders send
         ' amounts derived from this value, so whatever is stored for the reference decides what
         ' they send.
-        Dim iPreviousHoldAmount As Decimal = 0D
+        Dim PreviousHoldAmount As Decimal = 0D
         sql = "uspGetPreviousAmountHold @RefNo = '" & Replace(RefNo, "'", "''") & "'"
         objDal = New NewDal
-        iPreviousHoldAmount = CDec(objDal.ExecScalerQuiery(sql))
-        Return iPreviousHoldAmount
+        PreviousHoldAmount = CDec(objDal.ExecScalerQuiery(sql))
+        Return PreviousHoldAmount
     End Function
 
 End Class
