@@ -461,9 +461,7 @@ Public Class clsFinnacleWSXMLtransformation
             ' order. With no entries every value stays an empty string, and the message goes out
             ' with empty account, amount and currency fields.
             Dim settleNodes As XmlNodeList = xmlComeFromIntegra.GetElementsByTagName("CrDr")
-            Dim iCount As Integer = 0
             For Each Item As XmlNode In settleNodes
-                iCount += 1
                 ' Type must be a child element of each entry; if it or any field read below is
                 ' missing, the indexer returns Nothing and InnerText throws.
                 Dim strEntryType As String = Item("Type").InnerText
@@ -1182,9 +1180,7 @@ Public Class clsFinnacleWSXMLtransformation
 
         ' ArrayList.IndexOf compares with Equals, so a string match is exact and case-sensitive.
         ' For duplicate labels the first match wins, and a miss returns -1.
-        Dim objFind As Object
-        objFind = strIdValue
-        Dim objIndex As Int32 = myList.IndexOf(objFind)
+        Dim objIndex As Int32 = myList.IndexOf(strIdValue)
         If objIndex < 0 Then
             Return -1
         Else
@@ -1203,17 +1199,15 @@ Public Class clsFinnacleWSXMLtransformation
             Dim ex1 As New Exception("Error - Invalid XML Response form FinWS.  Attribute : " & strIdValue & " is not found in response XML ")
 
             Dim intIndexNo As Int32
-            Dim ob As Object
             ' And evaluates both counts every time; the node count is compared with the label
             ' count because the label index is used directly as a node index.
             If myArList.Count > 0 And xnListFrom.Count >= myArList.Count Then
-                ob = strIdValue
-                intIndexNo = myArList.IndexOf(ob)
+                intIndexNo = myArList.IndexOf(strIdValue)
                 If intIndexNo < 0 Then
                     FindMyAttributeValue = Nothing
                     Throw ex1
                 Else
-                    FindMyAttributeValue = Convert.ToString(xnListFrom.Item(intIndexNo).InnerXml)
+                    FindMyAttributeValue = xnListFrom.Item(intIndexNo).InnerXml
                 End If
             Else
                 FindMyAttributeValue = Nothing
