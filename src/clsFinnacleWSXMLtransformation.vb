@@ -206,7 +206,7 @@ Public Class clsFinnacleWSXMLtransformation
             Dim primaryAcctNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/AccountNo")
             ' STANLen must parse as a 16-bit integer. If the request id already has at least that
             ' many digits, PadLeft leaves it unchanged, so the field can be longer than STANLen.
-            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(CInt(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText)), "0")
+            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText), "0")
             Dim strAcID1 = xmlFinacleDefaultParam.GetElementsByTagName("AcctIdBankidPrefix")(0).InnerText
             ' AcID1 is made of three fixed-width blocks: the bank prefix padded with spaces to
             ' AcctIdBankidLen, the branch prefix padded to AcctIdBranchLen, then the account
@@ -258,7 +258,7 @@ Public Class clsFinnacleWSXMLtransformation
             Dim primaryAcctNo = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/AccountNo")
             ' The amount is passed through as the request's text, with no parsing or reformatting.
             Dim Amount = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/Amount")
-            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(CInt(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText)), "0")
+            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText), "0")
             ' PrivateUse125 is a one-letter marker, then DCCID/Reasoncode padded with spaces to
             ' PUPart1Len, then Reasoncode again padded to PUReasonCodeLen, then today's date as
             ' yyyyMMdd. Example: DCCID AB, Reasoncode R1, PUPart1Len 8 and PUReasonCodeLen 4 give
@@ -318,7 +318,7 @@ Public Class clsFinnacleWSXMLtransformation
             ' text must convert with Convert.ToDecimal under the current culture.
             Dim PreviousHoldAmt = GetPreviousHoldAmount(transactionId)
             Dim ModifiedAmount As Decimal = Convert.ToDecimal(Amount) - PreviousHoldAmt
-            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(CInt(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText)), "0")
+            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText), "0")
             Dim strPrivateUse125 As String
             ' Example: a new amount of 1500 against a previous 1000 gives +500 and marker P; a new
             ' 800 against 1000 gives -200 and marker N. A zero difference also takes the N branch
@@ -381,7 +381,7 @@ Public Class clsFinnacleWSXMLtransformation
             ' The amount comes from the database rather than the request, and CStr formats it with
             ' the current culture.
             Dim Amount As String = CStr(GetPreviousHoldAmount(refNo))
-            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(CInt(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText)), "0")
+            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText), "0")
 
 
             ' The marker is fixed as N here, whereas the hold builder always uses P and the modify
@@ -433,7 +433,7 @@ Public Class clsFinnacleWSXMLtransformation
             Dim TxnCode As String = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/TxnCode")
             Dim BookingDate As String = GetSingleNodeTextbyNodePath(xmlComeFromIntegra, "/Data/BookingDate")
 
-            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(CInt(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText)), "0")
+            Dim strSTAN As String = iTxnRefNum.ToString.PadLeft(Convert.ToInt16(xmlFinacleDefaultParam.GetElementsByTagName("STANLen")(0).InnerText), "0")
 
             Dim CrTxnAmount As String = ""
             Dim CrTxnCurrency As String = ""
