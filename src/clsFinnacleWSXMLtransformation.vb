@@ -157,8 +157,8 @@ Public Class clsFinnacleWSXMLtransformation
         End Try
     End Function
 
-    ''' <summary>This function is used for create main "Globus" node as root Header in Finws Request<PARAM name="xmlDocfinwsRequest"></PARAM><PARAM name="xmlComeFromIntegra"></PARAM><PARAM name="iInterface_Mode"></PARAM><EXCEPTION cref="Exception("CreateRequestHeaderBockXml" + Err.Description)"></EXCEPTION></summary>
-    Private Function CreateRequestHeaderBockXml(ByVal xmlDocfinwsRequest As System.Xml.XmlDocument, ByVal xmlComeFromIntegra As System.Xml.XmlDocument, ByVal iInterface_Mode As Integer) As System.Xml.XmlElement
+    ''' <summary>This function is used for create main "Globus" node as root Header in Finws Request<PARAM name="xmlDocfinwsRequest"></PARAM><PARAM name="xmlComeFromIntegra"></PARAM><PARAM name="iInterface_Mode"></PARAM><EXCEPTION cref="Exception("CreateRequestHeaderBlockXml" + Err.Description)"></EXCEPTION></summary>
+    Private Function CreateRequestHeaderBlockXml(ByVal xmlDocfinwsRequest As System.Xml.XmlDocument, ByVal xmlComeFromIntegra As System.Xml.XmlDocument, ByVal iInterface_Mode As Integer) As System.Xml.XmlElement
         ' Writes a Globus root with namespace and schema-location attributes and an empty
         ' ofsmlHeader into the given document, which must therefore have no root yet. The returned
         ' serviceRequest element belongs to the same document but is not attached, so the caller
